@@ -823,8 +823,8 @@ Public Class clsBoothStatus
 
                     cBoothCharges = Space(10 - Len(ds3.Tables(0).Rows(index).Item(2).ToString)) + _
                         FormatCurrency(ds3.Tables(0).Rows(index).Item(2).ToString, 2, , TriState.True, TriState.True)   '--Rental charges -- Energy Management Unit:  $12.00; 
-                    Others2 = Space(10 - Len(ds3.Tables(0).Rows(index).Item(2).ToString)) + _
-                        FormatCurrency(ds3.Tables(0).Rows(index).Item(2).ToString, 2, , TriState.True, TriState.True)
+                    Others2 = Space(10 - Len(ds3.Tables(0).Rows(index).Item(3).ToString)) + _
+                        FormatCurrency(ds3.Tables(0).Rows(index).Item(3).ToString, 2, , TriState.True, TriState.True)
                     cBoothStatusLists1 = cBoothStatusLists1 + cBoothDataDesc & ": " & SelectList1 & ": " & cBoothCharges & ": " & Others2 & ";"
                 Next
                 cBoothStatusLists1 = Left(cBoothStatusLists1, Len(cBoothStatusLists1) - 1)
