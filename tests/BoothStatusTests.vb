@@ -116,6 +116,7 @@ Public Class BoothStatusTests
         Assert.Equal(True, CBool(Scalar("SELECT brd_bln_Absentee FROM BoothRentalDates WHERE brd_txt_BoothNumber = @p0 AND brd_num_DeletionLog = 0", "T" & v)))
         Assert.Equal(Date.Today, CDate(Scalar("SELECT mrn_dtm_AbsentDay FROM MonthlyRentals WHERE mrn_txt_BoothNumber = @p0", "T" & v)))
         Assert.Equal("Monthly", CStr(Scalar("SELECT Bma_txt_RentalType FROM BoothMadeAvailable WHERE Bma_num_AccountReceiptId = @p0 AND Bma_txt_BoothNumber = @p1 AND Bma_txt_MadeAvailableType = 'Absent'", receipt, "T" & v)))
+        Assert.Equal("Booth Data Error", clsBoothStatus.MarkAbsentee(UserId, "PC1", "T" & v, "Absent", Day, "FALSE"))
     End Sub
 
     <Fact>

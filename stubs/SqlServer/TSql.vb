@@ -34,8 +34,9 @@ Public Module TSql
     'Runs a batch with the call's parameters; CREATE PROCEDURE is kept in the database
     Public Function Execute(conn As NpgsqlConnection, sql As String, params As Dictionary(Of String, Object)) As NpgsqlDataReader
         Dim proc = CreateProcedure.Match(sql)
-        Dim cmd As New NpgsqlCommand("INSERT INTO tds_procedures VALUES (@name, @body)", conn)
+        Dim cmd As New NpgsqlCommand With {.Connection = conn}
         If proc.Success Then
+            cmd.CommandText = "INSERT INTO tds_procedures VALUES (@name, @body)"
             cmd.Parameters.AddWithValue("name", proc.Groups(1).Value.ToLowerInvariant)
             cmd.Parameters.AddWithValue("body", proc.Groups(3).Value)
         Else

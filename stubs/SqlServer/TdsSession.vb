@@ -37,7 +37,8 @@ Public Class TdsSession
                 End Select
                 Send()
             Loop
-        Catch ex As IOException
+        Catch ex As Exception 'the client is dropped
+            Console.Error.WriteLine(ex.Message)
         Finally
             stream.Dispose()
             conn?.Dispose()
@@ -174,7 +175,7 @@ Public Class TdsSession
                     Done(final, &H10, reader.RecordsAffected)
                 End If
             End Using
-        Catch ex As Exception When TypeOf ex IsNot IOException
+        Catch ex As Exception
             Token(&HAA, Sub(t)
                             t.Write(50000)
                             t.Write(New Byte() {1, 16})
