@@ -22,6 +22,7 @@ Public Class clsBoothStatus
         Dim ds As New DataSet
         Dim da As New SqlDataAdapter
         Dim sqlComm As New SqlCommand
+        Dim connection As New SqlConnection(_connStr)   'a connection of this call's own, so that calls at the same time don't share one
 
         'ALL thier types Select and calculation required in the results---Following variables needs to be declared
         Dim BoothStatusList As String = String.Empty
@@ -107,6 +108,7 @@ Public Class clsBoothStatus
         Dim ds As New DataSet
         Dim da As New SqlDataAdapter
         Dim sqlComm As New SqlCommand
+        Dim connection As New SqlConnection(_connStr)   'a connection of this call's own, so that calls at the same time don't share one
 
         'ALL thier types Select and calculation required in the results---Following variables needs to be declared
         Dim BoothStatusList As String = String.Empty
@@ -190,6 +192,7 @@ Public Class clsBoothStatus
         Dim ds As New DataSet
         Dim da As New SqlDataAdapter
         Dim sqlComm As New SqlCommand
+        Dim connection As New SqlConnection(_connStr)   'a connection of this call's own, so that calls at the same time don't share one
 
         'ALL thier types Select and calculation required in the results---Following variables needs to be declared
         Dim BoothStatusList As String = String.Empty
@@ -818,7 +821,7 @@ Public Class clsBoothStatus
             If ds3.Tables(0).Rows.Count > 0 Then
                 For index As Integer = 0 To ds3.Tables(0).Rows.Count - 1
                     'pad the columns with spaces so the list lines up
-                    cBoothDataDesc = ds3.Tables(0).Rows(index).Item(0).ToString + Space(35 - Len(ds3.Tables(0).Rows(index).Item(0).ToString))
+                    cBoothDataDesc = ds3.Tables(0).Rows(index).Item(0).ToString.PadRight(35)
                     SelectList1 = ds3.Tables(0).Rows(index).Item(1).ToString + Space(35 - Len(ds3.Tables(0).Rows(index).Item(1).ToString))
 
                     cBoothCharges = Space(10 - Len(ds3.Tables(0).Rows(index).Item(2).ToString)) + _
@@ -898,7 +901,7 @@ Public Class clsBoothStatus
             If ds3.Tables(0).Rows.Count > 0 Then
                 For index As Integer = 0 To ds3.Tables(0).Rows.Count - 1
                     'pad the columns with spaces so the list lines up
-                    cBoothDataDesc = ds3.Tables(0).Rows(index).Item(0).ToString + Space(35 - Len(ds3.Tables(0).Rows(index).Item(0).ToString))
+                    cBoothDataDesc = ds3.Tables(0).Rows(index).Item(0).ToString.PadRight(35)
 
                     Others1 = Space(10 - Len(ds3.Tables(0).Rows(index).Item(1).ToString)) + _
                         FormatCurrency(ds3.Tables(0).Rows(index).Item(1).ToString, 2, , TriState.True, TriState.True)   '--Rental charges -- Energy Management Unit:  $12.00; 
@@ -1028,6 +1031,10 @@ Public Class clsBoothStatus
 
         'get the account receipt id 
         strReturnValue = clsGeneral.GetAccountReceiptID(CStr(strCurrentDate), CStr(strCurrentTime), UserId)
+        If String.Equals("0", strReturnValue) Then
+            strReturnValue = "RETRIEVE: ACCOUNT RECEIPTS"
+            Return strReturnValue
+        End If
         'Update BoothRentalDates deletion log
         Try
             sbSQL.Clear()

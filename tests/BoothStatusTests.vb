@@ -68,6 +68,14 @@ Public Class BoothStatusTests
     End Sub
 
     <Fact>
+    Public Sub Booth_Status_AnswersCallsMadeAtTheSameTime()
+        Dim v = TwoBooths()
+        Dim lists(7) As String
+        Threading.Tasks.Parallel.For(0, lists.Length, Sub(i) lists(i) = clsBoothStatus.Booth_Status(Day, "P" & v))
+        Assert.All(lists, Sub(list) Assert.Equal($"B : T{v} : Daily : $10.00 : Corner, power;A : U{v} :  : $0.00 : Aisle;", list))
+    End Sub
+
+    <Fact>
     Public Sub Booth_Rented_ListsOnlyTheBookedBooth()
         Dim v = TwoBooths()
         Assert.Equal($"B : T{v} : Daily : $10.00 : Corner, power;", clsBoothStatus.Booth_Rented(Day, "P" & v))
