@@ -62,17 +62,13 @@ Public Class BoothStatusTests
     End Function
 
     <Fact>
-    Public Sub Booth_Status_ShowsAFreeBoothAsAAndABookedOneAsB()
+    Public Sub Booth_Status_ShowsAFreeBoothAsAAndABookedOneAsB_AlsoToCallsMadeAtTheSameTime()
         Dim v = TwoBooths()
-        Assert.Equal($"B : T{v} : Daily : $10.00 : Corner, power;A : U{v} :  : $0.00 : Aisle;", clsBoothStatus.Booth_Status(Day, "P" & v))
-    End Sub
-
-    <Fact>
-    Public Sub Booth_Status_AnswersCallsMadeAtTheSameTime()
-        Dim v = TwoBooths()
+        Dim expected = $"B : T{v} : Daily : $10.00 : Corner, power;A : U{v} :  : $0.00 : Aisle;"
+        Assert.Equal(expected, clsBoothStatus.Booth_Status(Day, "P" & v))
         Dim lists(7) As String
         Threading.Tasks.Parallel.For(0, lists.Length, Sub(i) lists(i) = clsBoothStatus.Booth_Status(Day, "P" & v))
-        Assert.All(lists, Sub(list) Assert.Equal($"B : T{v} : Daily : $10.00 : Corner, power;A : U{v} :  : $0.00 : Aisle;", list))
+        Assert.All(lists, Sub(list) Assert.Equal(expected, list))
     End Sub
 
     <Fact>
