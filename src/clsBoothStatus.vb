@@ -197,12 +197,10 @@ Public Class clsBoothStatus
         'ALL thier types Select and calculation required in the results---Following variables needs to be declared
         Dim BoothStatusList As String = String.Empty
         Dim boothData As String = String.Empty
-        Dim boothStatus As String = String.Empty
         Dim boothNumber As String = String.Empty
         Dim sBoothType As String = String.Empty
         Dim sSpaceOfferStatus As String
         Dim strRentalCharges As String = String.Empty
-        Dim strBalance As String = String.Empty
         Dim strCurrentBalance As String = String.Empty
         sSpaceOfferStatus = String.Empty
 
@@ -277,9 +275,7 @@ Public Class clsBoothStatus
         Dim strDayOfWeek1 As String
         Dim sDate As Date
         Dim strShortDayName As String
-        Dim sVendorBalance As Double
         Dim ds As DataSet
-        Dim curOnAccount As Double
         Dim sErrorLogFile As String        'stores name of error log file
         Dim sblnMakeAuditTrailReport As String
         Dim strReturnValue As String
@@ -287,7 +283,6 @@ Public Class clsBoothStatus
         Dim db As New clsDBFunctions
         Dim sAccountReceiptId As String
         Dim strMarketsAvailable As String
-        Dim strRefund As String
         Dim strSalesTax As String
         Dim currentVendorBalance As Double
         Dim strPotentialRefund As String
@@ -302,11 +297,8 @@ Public Class clsBoothStatus
         sNotes = String.Empty
         strPotentialRefund = String.Empty
         strMarketsAvailable = String.Empty
-        strRefund = String.Empty
         strSecondLevel = String.Empty
         sSLTax = 0.0
-        curOnAccount = 0.0
-        sVendorBalance = 0.0
         ConfigSettings = System.Configuration.ConfigurationManager.AppSettings
         sErrorLogFile = String.Empty
         sDate = Date.Now
@@ -350,18 +342,15 @@ Public Class clsBoothStatus
 
             If (strHoldValues(5).Trim).Equals("0.0000") Then
                 strPotentialRefund = strHoldValues(5).Trim
-                strRefund = strHoldValues(5).Trim
                 strSalesTax = strHoldValues(5).Trim
             Else
                 strPotentialRefund = "-" + (strHoldValues(5).Trim)
-                strRefund = "-" + (strHoldValues(5).Trim)
                 strSalesTax = strHoldValues(5).Trim
             End If
 
             'zero out the refund if asked to do so
             If UCase(ZeroOutRefund) = "TRUE" Then
                 strPotentialRefund = "0"
-                strRefund = "0"
                 strSalesTax = "0"
             End If
 
@@ -718,11 +707,8 @@ Public Class clsBoothStatus
 
     Public Shared Function BookedBooths(MarketDay As String, VendorID As String) As String
         Dim ds3 As DataSet
-        Dim ds4 As DataSet
         Dim ObjDB3 As New clsDBFunctions
         ds3 = New DataSet
-        ds4 = New DataSet
-        Dim da As New SqlDataAdapter
         Dim sqlComm As New SqlCommand
         Dim sSQLQuery1 As New StringBuilder
         Dim sSQLQuery As New StringBuilder
@@ -867,11 +853,8 @@ Public Class clsBoothStatus
 
     Public Shared Function OtherItems(ByVal MarketDay As String, ByVal VendorID As String) As String
         Dim ds3 As DataSet
-        Dim ds4 As DataSet
         Dim ObjDB3 As New clsDBFunctions
         ds3 = New DataSet
-        ds4 = New DataSet
-        Dim da As New SqlDataAdapter
         Dim sqlComm As New SqlCommand
         Dim sSQLQuery1 As New StringBuilder
         Dim cBoothStatusLists As String = String.Empty
@@ -937,10 +920,8 @@ Public Class clsBoothStatus
         Dim ObjDB As New clsDBFunctions
         Dim sbSQL As New StringBuilder
         Dim cmdText As New SqlCommand
-        Dim ds As New DataSet
         ConfigSettings = System.Configuration.ConfigurationManager.AppSettings
         Dim strErrorLog As String = String.Empty
-        Dim dtmNow As Date = Date.Now
         Dim strCurrentDate As Date = Date.Today
         Dim strCurrentTime As Date = TimeOfDay
         Dim strBoothData As String = String.Empty
@@ -959,7 +940,6 @@ Public Class clsBoothStatus
         Dim strRentalTypeName As String = String.Empty
         Dim strUserName As String = String.Empty
         Dim strNotes As String = String.Empty
-        Dim VendorOnAccount As String = String.Empty
 
         Try
 
