@@ -706,22 +706,22 @@ Public Class clsBoothStatus
 
 
     Public Shared Function BookedBooths(MarketDay As String, VendorID As String) As String
-        Dim ds3 As DataSet
-        Dim ObjDB3 As New clsDBFunctions
-        ds3 = New DataSet
+        Dim ds As DataSet
+        Dim ObjDB As New clsDBFunctions
+        ds = New DataSet
         Dim sqlComm As New SqlCommand
-        Dim sSQLQuery1 As New StringBuilder
+        Dim sSQLOtherItems As New StringBuilder
         Dim sSQLQuery As New StringBuilder
-        Dim sSQLQuery4 As New StringBuilder
+        Dim sSQLOnAccount As New StringBuilder
         Dim cBoothStatusLists As String = String.Empty
         Dim cBoothNumber As String = String.Empty
         Dim cBoothCharges As String = String.Empty
         Dim cBoothDataDesc As String = String.Empty
-        Dim cBoothStatusLists1 As String = String.Empty
+        Dim cOtherItemsLists As String = String.Empty
         Dim selectlists As String = String.Empty
-        Dim Others2 As String = String.Empty
-        Dim SelectList1 As String = String.Empty
-        Dim others3 As String = String.Empty
+        Dim cTotalCharge As String = String.Empty
+        Dim cQuantity As String = String.Empty
+        Dim cOnAccount As String = String.Empty
         Dim currentMonth As String
         Dim currentyear As String
         Dim dtMarketDay As Date
@@ -736,15 +736,15 @@ Public Class clsBoothStatus
             sqlComm.Parameters.Clear()
             sqlComm.Parameters.AddWithValue("@VendorID", VendorID)
             sqlComm.Parameters.AddWithValue("@MarketDay", MarketDay)
-            ObjDB3.SQLQuery = sSQLQuery.ToString
+            ObjDB.SQLQuery = sSQLQuery.ToString
             sqlComm.CommandText = sSQLQuery.ToString
-            ObjDB3.GetDataSet(ds3, sqlComm)
-            If ds3.Tables(0).Rows.Count > 0 Then
-                For index As Integer = 0 To ds3.Tables(0).Rows.Count - 1
+            ObjDB.GetDataSet(ds, sqlComm)
+            If ds.Tables(0).Rows.Count > 0 Then
+                For index As Integer = 0 To ds.Tables(0).Rows.Count - 1
 
-                    cBoothNumber = ds3.Tables(0).Rows(index).Item(0).ToString + Space(7 - Len(ds3.Tables(0).Rows(index).Item(0).ToString))
-                    cBoothCharges = Space(10 - Len(ds3.Tables(0).Rows(index).Item(1).ToString)) + _
-                                   FormatCurrency(ds3.Tables(0).Rows(index).Item(1).ToString, 2, , TriState.True, TriState.True)   '--Rental charges
+                    cBoothNumber = ds.Tables(0).Rows(index).Item(0).ToString + Space(7 - Len(ds.Tables(0).Rows(index).Item(0).ToString))
+                    cBoothCharges = Space(10 - Len(ds.Tables(0).Rows(index).Item(1).ToString)) + _
+                                   FormatCurrency(ds.Tables(0).Rows(index).Item(1).ToString, 2, , TriState.True, TriState.True)   '--Rental charges
 
                     cBoothStatusLists = cBoothStatusLists + cBoothNumber & ": " & cBoothCharges + ";"
                 Next
@@ -754,7 +754,7 @@ Public Class clsBoothStatus
             End If
 
             'Retrieve information about the Other Items in the Monthly Rentals ,Daily Rentals for a Vendor.
-            sSQLQuery1.Clear()
+            sSQLOtherItems.Clear()
 
             Try
                 dtMarketDay = Date.ParseExact(MarketDay, "MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
@@ -779,136 +779,136 @@ Public Class clsBoothStatus
             '(Eg, Total mo change of other rental in given month = Total of cmo_num_Quantity * cmo_cur_UnitPrice)
             '(Eg, Total dr change of other rental in given month = Total of dor_cur_UnitPrice * dor_num_Quantity)
             'Joined other rental charges with otherrentalcharges table. 
-            sSQLQuery1.Append("SELECT orc_txt_Description, cmo_num_Quantity AS Qty, cmo_cur_UnitPrice AS Charge, (cmo_num_Quantity * cmo_cur_UnitPrice) AS TotalCharge ")
-            sSQLQuery1.Append("FROM combinedmonthlyotherrentals, otherrentalcharges ")
-            sSQLQuery1.Append("WHERE cmo_num_OtherRentalChargeId = orc_seq_otherRentalChargeId ")
-            sSQLQuery1.Append("AND cmo_txt_RentalYearMonth = CONCAT('")
-            sSQLQuery1.Append(currentyear)
-            sSQLQuery1.Append("', '")
-            sSQLQuery1.Append(currentMonth)
-            sSQLQuery1.Append("') ")
-            sSQLQuery1.Append("AND cmo_num_VendorId = @VendorID ")
-            sSQLQuery1.Append("AND cmo_bln_Deleted = 'False' ")
-            sSQLQuery1.Append("UNION ALL ")
-            sSQLQuery1.Append("SELECT orc_txt_Description, dor_num_Quantity AS Qty, dor_cur_UnitPrice AS Charge, (dor_cur_UnitPrice * dor_num_Quantity) AS TotalCharge ")
-            sSQLQuery1.Append("FROM DailyOtherRentals, otherrentalcharges ")
-            sSQLQuery1.Append("WHERE dor_num_OtherRentalChargeId = orc_seq_otherRentalChargeId ")
-            sSQLQuery1.Append("AND dor_num_VendorId = @VendorID ")
-            sSQLQuery1.Append("AND dor_dtm_RentalDay = @MarketDay ")
-            sSQLQuery1.Append("AND dor_bln_Deleted = 'False' ")
+            sSQLOtherItems.Append("SELECT orc_txt_Description, cmo_num_Quantity AS Qty, cmo_cur_UnitPrice AS Charge, (cmo_num_Quantity * cmo_cur_UnitPrice) AS TotalCharge ")
+            sSQLOtherItems.Append("FROM combinedmonthlyotherrentals, otherrentalcharges ")
+            sSQLOtherItems.Append("WHERE cmo_num_OtherRentalChargeId = orc_seq_otherRentalChargeId ")
+            sSQLOtherItems.Append("AND cmo_txt_RentalYearMonth = CONCAT('")
+            sSQLOtherItems.Append(currentyear)
+            sSQLOtherItems.Append("', '")
+            sSQLOtherItems.Append(currentMonth)
+            sSQLOtherItems.Append("') ")
+            sSQLOtherItems.Append("AND cmo_num_VendorId = @VendorID ")
+            sSQLOtherItems.Append("AND cmo_bln_Deleted = 'False' ")
+            sSQLOtherItems.Append("UNION ALL ")
+            sSQLOtherItems.Append("SELECT orc_txt_Description, dor_num_Quantity AS Qty, dor_cur_UnitPrice AS Charge, (dor_cur_UnitPrice * dor_num_Quantity) AS TotalCharge ")
+            sSQLOtherItems.Append("FROM DailyOtherRentals, otherrentalcharges ")
+            sSQLOtherItems.Append("WHERE dor_num_OtherRentalChargeId = orc_seq_otherRentalChargeId ")
+            sSQLOtherItems.Append("AND dor_num_VendorId = @VendorID ")
+            sSQLOtherItems.Append("AND dor_dtm_RentalDay = @MarketDay ")
+            sSQLOtherItems.Append("AND dor_bln_Deleted = 'False' ")
 
             sqlComm.Parameters.Clear()
             sqlComm.Parameters.AddWithValue("@VendorID", VendorID)
             sqlComm.Parameters.AddWithValue("@MarketDay", MarketDay)
-            ObjDB3.SQLQuery = sSQLQuery1.ToString
-            sqlComm.CommandText = sSQLQuery1.ToString
-            ObjDB3.GetDataSet(ds3, sqlComm)
+            ObjDB.SQLQuery = sSQLOtherItems.ToString
+            sqlComm.CommandText = sSQLOtherItems.ToString
+            ObjDB.GetDataSet(ds, sqlComm)
 
-            If ds3.Tables(0).Rows.Count > 0 Then
-                For index As Integer = 0 To ds3.Tables(0).Rows.Count - 1
+            If ds.Tables(0).Rows.Count > 0 Then
+                For index As Integer = 0 To ds.Tables(0).Rows.Count - 1
                     'pad the columns with spaces so the list lines up
-                    cBoothDataDesc = ds3.Tables(0).Rows(index).Item(0).ToString.PadRight(35)
-                    SelectList1 = ds3.Tables(0).Rows(index).Item(1).ToString + Space(35 - Len(ds3.Tables(0).Rows(index).Item(1).ToString))
+                    cBoothDataDesc = ds.Tables(0).Rows(index).Item(0).ToString.PadRight(35)
+                    cQuantity = ds.Tables(0).Rows(index).Item(1).ToString + Space(35 - Len(ds.Tables(0).Rows(index).Item(1).ToString))
 
-                    cBoothCharges = Space(10 - Len(ds3.Tables(0).Rows(index).Item(2).ToString)) + _
-                        FormatCurrency(ds3.Tables(0).Rows(index).Item(2).ToString, 2, , TriState.True, TriState.True)   '--Rental charges -- Energy Management Unit:  $12.00; 
-                    Others2 = Space(10 - Len(ds3.Tables(0).Rows(index).Item(3).ToString)) + _
-                        FormatCurrency(ds3.Tables(0).Rows(index).Item(3).ToString, 2, , TriState.True, TriState.True)
-                    cBoothStatusLists1 = cBoothStatusLists1 + cBoothDataDesc & ": " & SelectList1 & ": " & cBoothCharges & ": " & Others2 & ";"
+                    cBoothCharges = Space(10 - Len(ds.Tables(0).Rows(index).Item(2).ToString)) + _
+                        FormatCurrency(ds.Tables(0).Rows(index).Item(2).ToString, 2, , TriState.True, TriState.True)   '--Rental charges -- Energy Management Unit:  $12.00; 
+                    cTotalCharge = Space(10 - Len(ds.Tables(0).Rows(index).Item(3).ToString)) + _
+                        FormatCurrency(ds.Tables(0).Rows(index).Item(3).ToString, 2, , TriState.True, TriState.True)
+                    cOtherItemsLists = cOtherItemsLists + cBoothDataDesc & ": " & cQuantity & ": " & cBoothCharges & ": " & cTotalCharge & ";"
                 Next
-                cBoothStatusLists1 = Left(cBoothStatusLists1, Len(cBoothStatusLists1) - 1)
+                cOtherItemsLists = Left(cOtherItemsLists, Len(cOtherItemsLists) - 1)
             Else
-                cBoothStatusLists1 = "No Spaces Booked"
+                cOtherItemsLists = "No Spaces Booked"
             End If
 
-            sSQLQuery4.Clear()
-            sSQLQuery4.Append("Select ven_cur_onaccount from vendors where ven_seq_vendorid= @VendorID")
+            sSQLOnAccount.Clear()
+            sSQLOnAccount.Append("Select ven_cur_onaccount from vendors where ven_seq_vendorid= @VendorID")
             sqlComm.Parameters.Clear()
             sqlComm.Parameters.AddWithValue("@VendorID", VendorID)
-            ObjDB3.SQLQuery = sSQLQuery4.ToString
-            sqlComm.CommandText = sSQLQuery4.ToString
-            ObjDB3.GetDataSet(ds3, sqlComm)
-            If ds3.Tables(0).Rows.Count > 0 Then
-                For index As Integer = 0 To ds3.Tables(0).Rows.Count - 1
-                    others3 = Space(10 - Len(ds3.Tables(0).Rows(index).Item(0).ToString)) + _
-                    FormatCurrency(ds3.Tables(0).Rows(index).Item(0).ToString, 2, , TriState.True, TriState.True)
+            ObjDB.SQLQuery = sSQLOnAccount.ToString
+            sqlComm.CommandText = sSQLOnAccount.ToString
+            ObjDB.GetDataSet(ds, sqlComm)
+            If ds.Tables(0).Rows.Count > 0 Then
+                For index As Integer = 0 To ds.Tables(0).Rows.Count - 1
+                    cOnAccount = Space(10 - Len(ds.Tables(0).Rows(index).Item(0).ToString)) + _
+                    FormatCurrency(ds.Tables(0).Rows(index).Item(0).ToString, 2, , TriState.True, TriState.True)
                 Next
             Else
 
-                others3 = "No Spaces Booked"
+                cOnAccount = "No Spaces Booked"
             End If
 
         Catch ex As Exception
             Throw New Exception(ex.Message)
         Finally
-            ObjDB3 = Nothing
+            ObjDB = Nothing
 
             connection.Close()
         End Try
 
-        selectlists = selectlists & cBoothStatusLists & "ಈ " & cBoothStatusLists1 & "ಈ " & others3
+        selectlists = selectlists & cBoothStatusLists & "ಈ " & cOtherItemsLists & "ಈ " & cOnAccount
         Return selectlists
 
     End Function
 
     Public Shared Function OtherItems(ByVal MarketDay As String, ByVal VendorID As String) As String
-        Dim ds3 As DataSet
-        Dim ObjDB3 As New clsDBFunctions
-        ds3 = New DataSet
+        Dim ds As DataSet
+        Dim ObjDB As New clsDBFunctions
+        ds = New DataSet
         Dim sqlComm As New SqlCommand
-        Dim sSQLQuery1 As New StringBuilder
-        Dim cBoothStatusLists As String = String.Empty
+        Dim sSQLOtherItems As New StringBuilder
+        Dim cOtherItemsLists As String = String.Empty
         Dim cBoothDataDesc As String = String.Empty
-        Dim Others1 As String = String.Empty
+        Dim cTotalCharge As String = String.Empty
 
         Try
 
             'Retrieve information about the Other Items in the Monthly Rentals ,Daily Rentals for a Vendor.
-            sSQLQuery1.Clear()
+            sSQLOtherItems.Clear()
 
             '(Eg, Total mo change of other rental in given month = Total of cmo_num_Quantity * cmo_cur_UnitPrice)
             '(Eg, Total dr change of other rental in given month = Total of dor_cur_UnitPrice * dor_num_Quantity)
-            sSQLQuery1.Append(" Select  orc_txt_Description,(cmo_num_Quantity*cmo_cur_UnitPrice) As TotalCharge  from combinedmonthlyotherrentals,otherrentalcharges ")
-            sSQLQuery1.Append("where cmo_num_OtherRentalChargeId = orc_seq_otherRentalChargeId And cmo_txt_RentalYearMonth = CONCAT(Year(Convert(DateTime, @MarketDay, 101)), ")
-            sSQLQuery1.Append("Right('0' + CONVERT(VARCHAR(2), MONTH(CONVERT(datetime, @MarketDay, 101))), 2)) and cmo_num_VendorId=@VendorID ")
-            sSQLQuery1.Append("Union all ")
-            sSQLQuery1.Append("Select orc_txt_Description,(dor_cur_UnitPrice*dor_num_Quantity) As TotalCharge from DailyOtherRentals,otherrentalcharges ")
-            sSQLQuery1.Append("where dor_num_OtherRentalChargeId = orc_seq_otherRentalChargeId And dor_num_VendorId = @VendorID And dor_dtm_RentalDay =@MarketDay")
+            sSQLOtherItems.Append(" Select  orc_txt_Description,(cmo_num_Quantity*cmo_cur_UnitPrice) As TotalCharge  from combinedmonthlyotherrentals,otherrentalcharges ")
+            sSQLOtherItems.Append("where cmo_num_OtherRentalChargeId = orc_seq_otherRentalChargeId And cmo_txt_RentalYearMonth = CONCAT(Year(Convert(DateTime, @MarketDay, 101)), ")
+            sSQLOtherItems.Append("Right('0' + CONVERT(VARCHAR(2), MONTH(CONVERT(datetime, @MarketDay, 101))), 2)) and cmo_num_VendorId=@VendorID ")
+            sSQLOtherItems.Append("Union all ")
+            sSQLOtherItems.Append("Select orc_txt_Description,(dor_cur_UnitPrice*dor_num_Quantity) As TotalCharge from DailyOtherRentals,otherrentalcharges ")
+            sSQLOtherItems.Append("where dor_num_OtherRentalChargeId = orc_seq_otherRentalChargeId And dor_num_VendorId = @VendorID And dor_dtm_RentalDay =@MarketDay")
             sqlComm.Parameters.Clear()
             sqlComm.Parameters.AddWithValue("@VendorID", VendorID)
             sqlComm.Parameters.AddWithValue("@MarketDay", MarketDay)
-            ObjDB3.SQLQuery = sSQLQuery1.ToString
-            sqlComm.CommandText = sSQLQuery1.ToString
-            ObjDB3.GetDataSet(ds3, sqlComm)
+            ObjDB.SQLQuery = sSQLOtherItems.ToString
+            sqlComm.CommandText = sSQLOtherItems.ToString
+            ObjDB.GetDataSet(ds, sqlComm)
 
-            If ds3.Tables(0).Rows.Count > 0 Then
-                For index As Integer = 0 To ds3.Tables(0).Rows.Count - 1
+            If ds.Tables(0).Rows.Count > 0 Then
+                For index As Integer = 0 To ds.Tables(0).Rows.Count - 1
                     'pad the columns with spaces so the list lines up
-                    cBoothDataDesc = ds3.Tables(0).Rows(index).Item(0).ToString.PadRight(35)
+                    cBoothDataDesc = ds.Tables(0).Rows(index).Item(0).ToString.PadRight(35)
 
-                    Others1 = Space(10 - Len(ds3.Tables(0).Rows(index).Item(1).ToString)) + _
-                        FormatCurrency(ds3.Tables(0).Rows(index).Item(1).ToString, 2, , TriState.True, TriState.True)   '--Rental charges -- Energy Management Unit:  $12.00; 
+                    cTotalCharge = Space(10 - Len(ds.Tables(0).Rows(index).Item(1).ToString)) + _
+                        FormatCurrency(ds.Tables(0).Rows(index).Item(1).ToString, 2, , TriState.True, TriState.True)   '--Rental charges -- Energy Management Unit:  $12.00; 
 
-                    cBoothStatusLists = cBoothStatusLists + cBoothDataDesc & ": " & Others1 & ";"
+                    cOtherItemsLists = cOtherItemsLists + cBoothDataDesc & ": " & cTotalCharge & ";"
 
                 Next
 
-                cBoothStatusLists = Left(cBoothStatusLists, Len(cBoothStatusLists) - 1)
+                cOtherItemsLists = Left(cOtherItemsLists, Len(cOtherItemsLists) - 1)
             Else
-                cBoothStatusLists = "No Spaces Booked"
+                cOtherItemsLists = "No Spaces Booked"
             End If
 
-            Return cBoothStatusLists
+            Return cOtherItemsLists
 
         Catch ex As Exception
             Throw New Exception(ex.Message)
         Finally
-            ObjDB3 = Nothing
+            ObjDB = Nothing
 
             connection.Close()
         End Try
 
-        Return cBoothStatusLists
+        Return cOtherItemsLists
     End Function
 
 
