@@ -272,9 +272,9 @@ Public Class clsBoothStatus
         Dim strBoothData As String
         Dim sBoothType As String
         Dim iCategory As Short
-        Dim strDayOfWeek1 As String
+        Dim strDayOfWeek As String
         Dim sDate As Date
-        Dim strShortDayName As String
+        Dim strDayName As String
         Dim ds As DataSet
         Dim sErrorLogFile As String        'stores name of error log file
         Dim sblnMakeAuditTrailReport As String
@@ -302,14 +302,14 @@ Public Class clsBoothStatus
         ConfigSettings = System.Configuration.ConfigurationManager.AppSettings
         sErrorLogFile = String.Empty
         sDate = Date.Now
-        Dim strCurrentDate As Date = Date.Today
-        Dim strCurrentTime As Date = TimeOfDay
+        Dim dtmCurrentDate As Date = Date.Today
+        Dim dtmCurrentTime As Date = TimeOfDay
         Dim sUsername As String
         Dim vendor_id As Long
         Dim sVendorName As String
         Dim sBoothDate As Date = Date.Parse(BoothDate)
 
-        strShortDayName = sBoothDate.ToString("dddd")
+        strDayName = sBoothDate.ToString("dddd")
         strReturnValue = String.Empty
         strBoothData = String.Empty
         sBoothType = String.Empty
@@ -320,7 +320,7 @@ Public Class clsBoothStatus
         sUsername = String.Empty
         sblnMakeAuditTrailReport = String.Empty
 
-        strDayOfWeek1 = Left(Now.DayOfWeek.ToString, 2)
+        strDayOfWeek = Left(Now.DayOfWeek.ToString, 2)
 
         Try
 
@@ -395,9 +395,9 @@ Public Class clsBoothStatus
             sbSQL.Append(" arc_cur_SalesTaxAmount, arc_num_UserId, arc_mem_Notes, arc_cur_PriorBalance, ")
             sbSQL.Append(" arc_cur_SecondTaxAmount, arc_num_RentalType, arc_dtm_SystemDate, arc_txt_PCName, ")
             sbSQL.Append(" arc_dtm_SystemTime, arc_bln_Absentee, arc_bln_refund) ")
-            sbSQL.Append(" VALUES ('" & vendor_id & "', @VendorName, '" & strCurrentDate & "', '" & strPotentialRefund & "', '" & strMarketsAvailable & "', 0, 0,")
+            sbSQL.Append(" VALUES ('" & vendor_id & "', @VendorName, '" & dtmCurrentDate & "', '" & strPotentialRefund & "', '" & strMarketsAvailable & "', 0, 0,")
             sbSQL.Append(" '" & strSecondLevel & "','" & CInt(UserId) & "','" & sNotes & "', '" & currentVendorBalance * -1 & "', '" & sSLTax & "', '" & sRentalType & "', ")
-            sbSQL.Append(" '" & strCurrentDate & "', @PCName, '" & strCurrentTime & "', '1', '1' ) ")
+            sbSQL.Append(" '" & dtmCurrentDate & "', @PCName, '" & dtmCurrentTime & "', '1', '1' ) ")
 
             cmdText.Parameters.Clear()
             cmdText.Parameters.AddWithValue("@VendorName", sVendorName)
@@ -410,13 +410,13 @@ Public Class clsBoothStatus
             strReturnValue = "INSERT: ACCOUNT RECEIPTS"
             sErrorLogFile = "MobilRental Log\MRA_" & PCName & "_" & Format(Now, "MMM").ToUpper
             clsGeneral.LogEntry("MARK ABSENTEE: UserId: " & UserId & ". Insertion into AccountReceipts unsuccessful. [" &
-                              vendor_id & ", " & UserId & ", " & PCName & ", " & strCurrentDate & ", " & strCurrentDate & ", " & strCurrentTime & "]", _
+                              vendor_id & ", " & UserId & ", " & PCName & ", " & dtmCurrentDate & ", " & dtmCurrentDate & ", " & dtmCurrentTime & "]", _
                               ConfigSettings.Item("LogFile") & sErrorLogFile)
             Return strReturnValue
         End Try
 
         'Retrieve the newly assigned receipt ID
-        strReturnValue = clsGeneral.GetAccountReceiptID(CStr(strCurrentDate), CStr(strCurrentTime), UserId)
+        strReturnValue = clsGeneral.GetAccountReceiptID(CStr(dtmCurrentDate), CStr(dtmCurrentTime), UserId)
         If String.Equals("0", strReturnValue) Then
             strReturnValue = "RETRIEVE: ACCOUNT RECEIPTS"
             sErrorLogFile = "MobilRental Log\MRA_" & PCName & "_" & Format(Now, "MMM").ToUpper
@@ -523,7 +523,7 @@ Public Class clsBoothStatus
                 sbSQL.Append(" '" & CInt(UserId) & "', @UserName, @Status) ")
 
                 cmdText.Parameters.Clear()
-                cmdText.Parameters.AddWithValue("@BoothType", sBoothType & "-" & strDayOfWeek1)
+                cmdText.Parameters.AddWithValue("@BoothType", sBoothType & "-" & strDayOfWeek)
                 cmdText.Parameters.AddWithValue("@BoothNumber", BoothNumber)
                 cmdText.Parameters.AddWithValue("@RentalTypeName", sRentalTypeName)
                 cmdText.Parameters.AddWithValue("@UserName", sUsername)
@@ -597,10 +597,10 @@ Public Class clsBoothStatus
 
                         sbSQL.Clear()
                         sbSQL.Append(" UPDATE MonthlyRentals ")
-                        sbSQL.Append(" SET mrn_dtm_AbsentDay = '" & strCurrentDate & "' ")
+                        sbSQL.Append(" SET mrn_dtm_AbsentDay = '" & dtmCurrentDate & "' ")
                         sbSQL.Append(" WHERE mrn_txt_BoothNumber = @BoothNumber ")
                         sbSQL.Append(" AND mrn_num_AccountReceiptId = '" & sAccountReceiptId & "' ")
-                        sbSQL.Append(" AND mrn_bln_" & strShortDayName & " = 'True' ")
+                        sbSQL.Append(" AND mrn_bln_" & strDayName & " = 'True' ")
                         cmdText.Parameters.Clear()
                         cmdText.Parameters.AddWithValue("@BoothNumber", BoothNumber)
                         db.SQLQuery = sbSQL.ToString
@@ -617,7 +617,7 @@ Public Class clsBoothStatus
 
                         sbSQL.Clear()
                         sbSQL.Append(" UPDATE WeeklyRentals ")
-                        sbSQL.Append(" SET wrn_dtm_AbsentDay = '" & strCurrentDate & "' ")
+                        sbSQL.Append(" SET wrn_dtm_AbsentDay = '" & dtmCurrentDate & "' ")
                         sbSQL.Append(" WHERE wrn_txt_BoothNumber = @BoothNumber ")
                         sbSQL.Append(" AND wrn_num_AccountReceiptId = '" & sAccountReceiptId & "' ")
                         sbSQL.Append(" AND wrn_dtm_RentalWeekday = CONVERT(varchar(10),@BoothDate,101) ")
@@ -638,7 +638,7 @@ Public Class clsBoothStatus
 
                         sbSQL.Clear()
                         sbSQL.Append(" UPDATE CombinedMonthlyRentals ")
-                        sbSQL.Append(" SET cmr_dtm_AbsentDay = '" & strCurrentDate & "' ")
+                        sbSQL.Append(" SET cmr_dtm_AbsentDay = '" & dtmCurrentDate & "' ")
                         sbSQL.Append(" WHERE cmr_txt_BoothNumber = @BoothNumber ")
                         sbSQL.Append(" AND cmr_num_AccountReceiptId = '" & sAccountReceiptId & "' ")
                         sbSQL.Append(" AND cmr_num_VendorId = '" & vendor_id & "' ")
@@ -658,7 +658,7 @@ Public Class clsBoothStatus
 
                         sbSQL.Clear()
                         sbSQL.Append(" UPDATE CombinedWeeklyRentals ")
-                        sbSQL.Append(" SET cwr_dtm_AbsentDay = '" & strCurrentDate & "' ")
+                        sbSQL.Append(" SET cwr_dtm_AbsentDay = '" & dtmCurrentDate & "' ")
                         sbSQL.Append(" WHERE cwr_txt_BoothNumber = @BoothNumber ")
                         sbSQL.Append(" AND cwr_num_AccountReceiptId = '" & sAccountReceiptId & "' ")
                         sbSQL.Append(" AND cwr_num_VendorId = '" & vendor_id & "' ")
@@ -922,8 +922,8 @@ Public Class clsBoothStatus
         Dim cmdText As New SqlCommand
         ConfigSettings = System.Configuration.ConfigurationManager.AppSettings
         Dim strErrorLog As String = String.Empty
-        Dim strCurrentDate As Date = Date.Today
-        Dim strCurrentTime As Date = TimeOfDay
+        Dim dtmCurrentDate As Date = Date.Today
+        Dim dtmCurrentTime As Date = TimeOfDay
         Dim strBoothData As String = String.Empty
         Dim strAccountReceiptId As String = String.Empty
         Dim strVendorId As String = String.Empty
@@ -988,9 +988,9 @@ Public Class clsBoothStatus
             sbSQL.Append(" arc_cur_SalesTaxAmount, arc_num_UserId, arc_mem_Notes, arc_cur_PriorBalance, ")
             sbSQL.Append(" arc_cur_SecondTaxAmount, arc_num_RentalType, arc_dtm_SystemDate, arc_txt_PCName, ")
             sbSQL.Append(" arc_dtm_SystemTime, arc_bln_Absentee, arc_bln_refund) ")
-            sbSQL.Append(" VALUES ('" & strVendorId & "', @VendorName, '" & strCurrentDate & "', '" & dblRentalCharges & "', '" & dblOtherCharges & "', '" & dblPaid & "', 0,")
+            sbSQL.Append(" VALUES ('" & strVendorId & "', @VendorName, '" & dtmCurrentDate & "', '" & dblRentalCharges & "', '" & dblOtherCharges & "', '" & dblPaid & "', 0,")
             sbSQL.Append(" '" & dblSalesTax & "','" & CInt(UserId) & "','" & strNotes & "', '" & CDbl(strVendorBalance) * -1 & "', '" & dblSecondLevelTax & "', '" & strRentalType & "', ")
-            sbSQL.Append(" '" & strCurrentDate & "', @PCName, '" & strCurrentTime & "', '0', '1' ) ")
+            sbSQL.Append(" '" & dtmCurrentDate & "', @PCName, '" & dtmCurrentTime & "', '0', '1' ) ")
 
             cmdText.Parameters.Clear()
             cmdText.Parameters.AddWithValue("@VendorName", strVendorName)
@@ -1004,13 +1004,13 @@ Public Class clsBoothStatus
             strReturnValue = "INSERT: ACCOUNT RECEIPTS"
             strErrorLog = "MobilRental Log\MRA_" & PCName & "_" & Format(Now, "MMM").ToUpper
             clsGeneral.LogEntry("MARK ABSENTEE: UserId: " & UserId & ". Insertion into AccountReceipts unsuccessful. [" &
-                              strVendorId & ", " & UserId & ", " & PCName & ", " & strCurrentDate & ", " & strCurrentDate & ", " & strCurrentTime & "]", _
+                              strVendorId & ", " & UserId & ", " & PCName & ", " & dtmCurrentDate & ", " & dtmCurrentDate & ", " & dtmCurrentTime & "]", _
                               ConfigSettings.Item("LogFile") & strErrorLog)
             Return strReturnValue
         End Try
 
         'get the account receipt id 
-        strReturnValue = clsGeneral.GetAccountReceiptID(CStr(strCurrentDate), CStr(strCurrentTime), UserId)
+        strReturnValue = clsGeneral.GetAccountReceiptID(CStr(dtmCurrentDate), CStr(dtmCurrentTime), UserId)
         If String.Equals("0", strReturnValue) Then
             strReturnValue = "RETRIEVE: ACCOUNT RECEIPTS"
             Return strReturnValue
