@@ -430,7 +430,7 @@ Public Class clsBoothStatus
             sbSQL.Clear()
 
             sbSQL.Append(" UPDATE Vendors ")
-            sbSQL.Append(" SET ven_cur_OnAccount = '" & CDbl(currentVendorBalance) + CDbl(strSalesTax) + CDbl(strSecondLevel) & "'")
+            sbSQL.Append(" SET ven_cur_OnAccount = '" & currentVendorBalance + CDbl(strSalesTax) + CDbl(strSecondLevel) & "'")
             sbSQL.Append(" WHERE ven_seq_VendorId = '" & vendor_id & "'")
 
             db.SQLQuery = sbSQL.ToString
@@ -549,7 +549,7 @@ Public Class clsBoothStatus
             sbSQL.Append(" ohs_cur_SalesTax, ohs_cur_SecLevelTax, ohs_num_Category, ohs_num_OriginalReceiptID) ")
             sbSQL.Append(" VALUES ('" & vendor_id & "', '" & strReturnValue & "', @BoothNumber, ")
             sbSQL.Append(" @BoothDate, '" & sRentalType & "', @BoothType, '" & strPotentialRefund & "', ")
-            sbSQL.Append(" '" & strSecondLevel & "', '" & sSLTax & "', '" & CInt(iCategory) & "', '" & sAccountReceiptId & "') ")
+            sbSQL.Append(" '" & strSecondLevel & "', '" & sSLTax & "', '" & iCategory & "', '" & sAccountReceiptId & "') ")
 
             cmdText.Parameters.Clear()
             cmdText.Parameters.AddWithValue("@BoothNumber", BoothNumber)
